@@ -1,0 +1,70 @@
+Imports System.Diagnostics
+Imports System.Reflection
+Imports Microsoft.Office.Interop
+
+Module Module1
+    Dim errorcodedefinition As String
+
+
+    ''' <summary>
+    ''' sTo can hold several addresses separated by semicolons, as the Outlook To field accepts.
+    ''' </summary>
+    Sub setEmailSend(sSubject As String, sBody As String, sTo As String, sCC As String, sFilename As String, sDisplayname As String)
+        Dim sMyMessageBody As String
+        Dim sMySubject As String
+
+        Dim oApp As New Microsoft.Office.Interop.Outlook.Application
+        Dim oMsg As Microsoft.Office.Interop.Outlook.MailItem
+
+
+        oMsg = oApp.CreateItem(Outlook.OlItemType.olMailItem)
+
+        sMyMessageBody = sBody
+        sMySubject = sSubject
+
+        oMsg.Subject = sMySubject
+        oMsg.Body = sMyMessageBody
+        oMsg.To = sTo
+        oMsg.CC = sCC
+
+        Dim attachPath = sFilename
+        Dim attachDisplayName = sDisplayname
+
+        ' Visual Basic compares Nothing equal to "", so SendErrorEmail, which passes Nothing, adds
+        ' no attachment.
+        If sFilename <> "" Then
+            ' The attachment position is the body length, which places it after the last
+            ' character. For example, a 60-character body gives position 60.
+            Dim attSource As Integer = Int(sMyMessageBody.Length)
+            Dim att As Outlook.Attachments = oMsg.Attachments
+            Dim att1 As Outlook.Attachment = att.Add(attachPath, Missing.Value, attSource, attachDisplayName)
+        End If
+
+        ' Save stores the item as a draft. Nothing here sends it, so the message waits in the mail
+        ' client.
+        oMsg.Save()
+    End Sub
+
+    Private Sub KillOutLookProcess()
+        Try
+            Dim proccessList = Process.GetProcessesByName("OUTLOOK")
+            Dim item As Process
+            For Each item In proccessList
+                item.Kill()
+            Next
+        Catch ex As Exception
+        End Try
+    End Sub
+
+    Function AppPath()
+        Dim strA As String
+        strA = AppDomain.CurrentDomain.BaseDirectory
+        Return strA
+    End Function
+
+    Sub SendErrorEmail()
+
+        setEmailSend("Error Notification!", "An error has occurred at " + DateAndTime.Now + " on Delete Duplicate Process! Restarting application.", "ops.alerts@example.com;support.team@example.com", "", Nothing, Nothing)
+
+    End Sub
+End Module
