@@ -7,7 +7,7 @@ Public Class Form1
     ''' <summary>
     ''' One connection object is shared by every step and is opened and closed again for each one.
     ''' </summary>
-    Dim sql_connection As New SqlConnection("Server=tcp:dbserver.example,1433;Database=AppDb;Uid=dbuser@dbserver;Pwd=YOUR_PASSWORD;Encrypt=yes;TrustServerCertificate=no;Connection Timeout=30;")
+    Dim sql_connection As New SqlConnection(ConfigurationManager.ConnectionStrings("ConnString").ConnectionString)
     Dim errorvalue As Integer
     Dim ConnString As String
     Dim a As String
@@ -209,7 +209,7 @@ Public Class Form1
             sqlComm.CommandTimeout = 0
             sqlComm.ExecuteNonQuery()
             sql_connection.Close()
-            Call ExecStoredProc9()
+            Call ExecStoredProc8()
             errorvalue = 0
         Catch ex As Exception
             ErrorMessage = ex.Message
@@ -426,7 +426,7 @@ Public Class Form1
 
         Dim outlook = Process.GetProcessesByName("outlook")
         ' Creating the Outlook application object starts Outlook if it is not running. For that
-        ' reason the restart draft is only made when Outlook is already up.
+        ' reason the restart notice is only sent when Outlook is already up.
         If outlook.Count > 0 Then
             setEmailSend("Application Restart(Delete Duplicates)", "Application for removing duplicates has restarted at " & Now & ".", "ops.alerts@example.com;support.team@example.com", "", sFilesource, sName)
         End If

@@ -33,16 +33,15 @@ Module Module1
         ' Visual Basic compares Nothing equal to "", so SendErrorEmail, which passes Nothing, adds
         ' no attachment.
         If sFilename <> "" Then
-            ' The attachment position is the body length, which places it after the last
-            ' character. For example, a 60-character body gives position 60.
-            Dim attSource As Integer = Int(sMyMessageBody.Length)
+            ' Outlook counts the attachment position from 1, so the body length + 1 places it after
+            ' the last character. For example, a 60-character body gives position 61.
+            Dim attSource As Integer = Int(sMyMessageBody.Length) + 1
             Dim att As Outlook.Attachments = oMsg.Attachments
             Dim att1 As Outlook.Attachment = att.Add(attachPath, Missing.Value, attSource, attachDisplayName)
         End If
 
-        ' Save stores the item as a draft. Nothing here sends it, so the message waits in the mail
-        ' client.
-        oMsg.Save()
+        ' Send delivers the message to the To and CC addresses.
+        oMsg.Send()
     End Sub
 
     Private Sub KillOutLookProcess()
