@@ -35,7 +35,7 @@ Module Module1
         If sFilename <> "" Then
             ' Outlook counts the attachment position from 1, so the body length + 1 places it after
             ' the last character. For example, a 60-character body gives position 61.
-            Dim attSource As Integer = Int(sMyMessageBody.Length) + 1
+            Dim attSource As Integer = sMyMessageBody.Length + 1
             Dim att As Outlook.Attachments = oMsg.Attachments
             Dim att1 As Outlook.Attachment = att.Add(attachPath, Missing.Value, attSource, attachDisplayName)
         End If
