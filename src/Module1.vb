@@ -10,34 +10,24 @@ Module Module1
     ''' sTo can hold several addresses separated by semicolons, as the Outlook To field accepts.
     ''' </summary>
     Sub setEmailSend(sSubject As String, sBody As String, sTo As String, sCC As String, sFilename As String, sDisplayname As String)
-        Dim sMyMessageBody As String
-        Dim sMySubject As String
-
         Dim oApp As New Microsoft.Office.Interop.Outlook.Application
         Dim oMsg As Microsoft.Office.Interop.Outlook.MailItem
 
 
         oMsg = oApp.CreateItem(Outlook.OlItemType.olMailItem)
 
-        sMyMessageBody = sBody
-        sMySubject = sSubject
-
-        oMsg.Subject = sMySubject
-        oMsg.Body = sMyMessageBody
+        oMsg.Subject = sSubject
+        oMsg.Body = sBody
         oMsg.To = sTo
         oMsg.CC = sCC
-
-        Dim attachPath = sFilename
-        Dim attachDisplayName = sDisplayname
 
         ' Visual Basic compares Nothing equal to "", so SendErrorEmail, which passes Nothing, adds
         ' no attachment.
         If sFilename <> "" Then
             ' Outlook counts the attachment position from 1, so the body length + 1 places it after
             ' the last character. For example, a 60-character body gives position 61.
-            Dim attSource As Integer = sMyMessageBody.Length + 1
-            Dim att As Outlook.Attachments = oMsg.Attachments
-            Dim att1 As Outlook.Attachment = att.Add(attachPath, Missing.Value, attSource, attachDisplayName)
+            Dim attSource As Integer = sBody.Length + 1
+            oMsg.Attachments.Add(sFilename, Missing.Value, attSource, sDisplayname)
         End If
 
         ' Send delivers the message to the To and CC addresses.
@@ -56,9 +46,7 @@ Module Module1
     End Sub
 
     Function AppPath()
-        Dim strA As String
-        strA = AppDomain.CurrentDomain.BaseDirectory
-        Return strA
+        Return AppDomain.CurrentDomain.BaseDirectory
     End Function
 
     Sub SendErrorEmail()
