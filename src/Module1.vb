@@ -26,8 +26,8 @@ Module Module1
         If sFilename <> "" Then
             ' Outlook counts the attachment position from 1, so the body length + 1 places it after
             ' the last character. For example, a 60-character body gives position 61.
-            Dim attSource As Integer = sBody.Length + 1
-            oMsg.Attachments.Add(sFilename, Missing.Value, attSource, sDisplayname)
+            Dim attPosition As Integer = sBody.Length + 1
+            oMsg.Attachments.Add(sFilename, Missing.Value, attPosition, sDisplayname)
         End If
 
         ' Send delivers the message to the To and CC addresses.
