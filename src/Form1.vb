@@ -439,8 +439,7 @@ Public Class Form1
         ' Only the catch blocks set ErrorMessage, so an ordinary close does not start a new
         ' instance. One example is Timer2 quitting after Notepad ends.
         If ErrorMessage <> "" Then
-            Dim MyProcess As New Process
-            MyProcess = Process.Start("C:\Users\appuser\Desktop\Stuffs\old\DeleteDups.exe", "")
+            Process.Start("C:\Users\appuser\Desktop\Stuffs\old\DeleteDups.exe", "")
         End If
 
         ' Every process named NOTEPAD is ended, including ones this program did not start. This
